@@ -1,0 +1,330 @@
+Imports System.Globalization
+Imports System
+Imports System.ComponentModel
+Imports System.Windows.Forms
+
+Public Class NumComboBox
+    Inherits ComboBox
+
+    Public Delegate Sub AfterChangedEventHandler(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Delegate Sub CancelEventHandler(ByVal sender As Object, ByVal e As System.EventArgs)
+
+    Public Event AfterChanged As AfterChangedEventHandler
+    Public Event Cancel As CancelEventHandler
+    '
+    ' swichtet einen Delay vor einem Button
+    '
+    Public Shared Changed As Boolean
+
+    ''' <summary>
+    ''' A major version above 5 means Vista or later. On those systems KeyDown does not turn Up,
+    ''' Down and Enter into tab moves.
+    ''' </summary>
+    Private Shared OsVista As Boolean = System.Environment.OSVersion.Version.Major > 5
+    '
+    ' setzt den Wertebereich
+    '
+    Private _RangeOfValue As NumEdit.RangeValue
+    ''' <summary>
+    ''' These defaults give a range of 0 to 100 until Min and Max are set.
+    ''' </summary>
+    Private _Min As Double = 0
+    Private _Max As Double = 100
+    '
+    ' setzt den Wert des Controls 0 = OK
+    '
+    Private _Error As Integer
+    '
+    ' zwischenspeicher Alt-Wert
+    '
+    Private _PreText As String
+
+    '
+    ' System Dezimaltrennzeichen
+    '
+    Dim _NumberDecimalSeparator As Char = CType(NumberFormatInfo.CurrentInfo.NumberDecimalSeparator, Char)
+
+    <System.ComponentModel.DescriptionAttribute("zulässiger Zahlenbereich"), CategoryAttribute("Wertebereich")> _
+    Public Property RangeOfValue() As NumEdit.RangeValue
+        Get
+            Return _RangeOfValue
+        End Get
+        Set(ByVal Value As NumEdit.RangeValue)
+            _RangeOfValue = Value
+        End Set
+    End Property
+    <DescriptionAttribute("untere Grenze für den Wertebereich"), CategoryAttribute("Wertebereich")> _
+    Public Property Min() As Double
+        Get
+            Return _Min
+        End Get
+        Set(ByVal Value As Double)
+            _Min = Value
+        End Set
+    End Property
+    <DescriptionAttribute("obere Grenze für den Wertebereich"), CategoryAttribute("Wertebereich")> _
+    Public Property Max() As Double
+        Get
+            Return _Max
+        End Get
+        Set(ByVal Value As Double)
+            _Max = Value
+        End Set
+    End Property
+
+    <System.ComponentModel.DescriptionAttribute("aktueller Wert"), System.ComponentModel.CategoryAttribute("Wertebereich")> _
+    Public Property Value() As String
+        Get
+            ' An empty numeric field reads as "0" and an empty Text field as "". Text that does
+            ' not convert gives "0", or "" for the Text range.
+            Try
+                If Text <> "" Then
+                    Select Case _RangeOfValue
+                        Case NumEdit.RangeValue.Num_Integer, NumEdit.RangeValue.Num_IntegerPlus
+                            Return (CType(Text, Integer)).ToString
+                        Case NumEdit.RangeValue.Num_Real, NumEdit.RangeValue.Num_RealPlus
+                            Dim dVal As Double
+                            dVal = CType(Text, Double)
+                            Return dVal.ToString
+                        Case Else
+                            Return Text
+                    End Select
+                Else
+                    If _RangeOfValue = NumEdit.RangeValue.Text Then
+                        Return ""
+                    End If
+                End If
+            Catch
+                If _RangeOfValue = NumEdit.RangeValue.Text Then
+                    Return ""
+                Else
+                    Return "0"
+                End If
+            End Try
+            Return "0"
+        End Get
+
+        Set(ByVal Value As String)
+            Text = Value
+            Me.SelectionStart = 0
+            Me.SelectionLength = 0
+            ' Clearing the selection leaves no text highlighted after a value is set from code.
+            Me.SelectedValue = Nothing
+        End Set
+    End Property
+
+    Public ReadOnly Property NotError() As Boolean
+        Get
+            ' Validated sets 110 when the value is below Min, 120 when above Max and 130 for a
+            ' formula error. Enter and Click reset it to 0.
+            Return _Error = 0
+        End Get
+    End Property
+
+    '
+    ' setzen vom Wa von TAB für KEy UP
+    '
+    Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
+
+        ' Escape and Return never reach the base class or the KeyPress handler. KeyDown still sees
+        ' both keys.
+        Dim eKey As Integer = System.Convert.ToInt32(e.KeyChar)
+
+        If eKey = Keys.Escape Or eKey = Keys.Return Then
+            e.Handled = True
+        Else
+            MyBase.OnKeyPress(e)
+        End If
+
+    End Sub
+    '
+    ' wenn ein formatfeld den Focus bekommt
+    '
+    Private Sub NumComboBox_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Enter
+        ' Text selektieren
+        Me.Select(0, Me.Text.Length)
+        ' Fehler zurücksetzen
+        _Error = 0
+        '
+        ' speichern des Alt-Wertes
+        '
+        _PreText = Me.Text
+    End Sub
+    '
+    ' wenn ein formatfeld den Focus bekommt bei Click
+    '
+    Private Sub NumComboBox_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Click
+        ' Fehler zurücksetzen
+        _Error = 0
+        '
+        ' speichern des Alt-Wertes
+        '
+        _PreText = Me.Text
+    End Sub
+    '
+    ' bei Verlassen eines Formatfeldes
+    '
+    Private Sub NumComboBox_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Validated
+
+        Dim Result As Double
+
+        ' A hidden field is not validated, so it shows no message and does not take focus.
+        If Not Me.Visible Then
+            Exit Sub
+        End If
+
+        Try
+
+            ' The Text range skips all checks. An empty numeric field becomes "0", or Min when Min
+            ' > 0 (Min 5 gives "5").
+            If _RangeOfValue <> NumEdit.RangeValue.Text Then
+                If Text = "" Then
+
+                    If _Min <= 0 Then
+                        Text = "0"
+                    End If
+                    If _Min > 0 Then
+                        Text = _Min.ToString
+                    End If
+                End If
+            Else
+                Return
+            End If
+
+            ' Text is only replaced by Result when IsOneValue is false. Integer ranges round half
+            ' to even, so 7.5 gives "8" and 2.5 gives "2".
+            ADFormularParser.Obj.Formular = Me.Text
+            Result = ADFormularParser.Obj.Result
+
+            If ADFormularParser.Obj.IsError Then
+                Me.Focus()
+                ' A formula error leaves before the range checks, with no message and no
+                ' AfterChanged.
+                _Error = 130
+                Exit Sub
+            End If
+
+
+            If Not ADFormularParser.Obj.IsOneValue Then
+
+                Select Case _RangeOfValue
+                    Case NumEdit.RangeValue.Num_Integer, NumEdit.RangeValue.Num_IntegerPlus
+                        Me.Text = System.Math.Round(Result).ToString("0")
+                    Case NumEdit.RangeValue.Num_Real, NumEdit.RangeValue.Num_RealPlus
+                        Me.Text = Result.ToString
+                End Select
+            End If
+
+            ' Both bounds are always checked. If Min > Max, both messages can appear and the code
+            ' ends at 120. Text that will not convert throws, and the handler below catches it.
+            If CType(Text, Double) < _Min Then
+                MsgBox(Text & " < " & _Min.ToString & " !", _
+                 MsgBoxStyle.OkOnly + _
+                 MsgBoxStyle.Critical, _
+                 "Eingabefehler")
+                _Error = 110
+            End If
+
+            If CType(Text, Double) > _Max Then
+                MsgBox(Text & " > " & _Max.ToString & " !", _
+                 MsgBoxStyle.OkOnly + _
+                 MsgBoxStyle.Critical, _
+                 "Eingabefehler")
+                _Error = 120
+            End If
+
+            ' AfterChanged fires only without an error and only when the text differs from the
+            ' value saved on Enter or Click.
+            If _Error <> 0 Then
+                Me.Focus()
+            Else
+                If Me.Text <> _PreText Then
+                    ' Event wenn geändert
+                    RaiseEvent AfterChanged(Me, System.EventArgs.Empty)
+                End If
+            End If
+        Catch ex As Exception
+            ' This path shows the message and returns focus, but leaves _Error unchanged.
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Me.Focus()
+        End Try
+
+    End Sub
+    '
+    ' ist alles OK
+    '
+    Private Sub NumComboBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+        Dim keyAsc As Integer
+
+        ' This is set on every key press, before any filtering and also for the Text range.
+        NumComboBox.Changed = True
+
+        If Me.RangeOfValue = NumEdit.RangeValue.Text Then Exit Sub
+
+        ' Only dot and comma are ever suppressed here. Digits, minus, backspace and all other
+        ' characters pass through.
+        keyAsc = Asc(e.KeyChar)
+
+        ' BackSpace
+        If keyAsc = 8 Then Exit Sub
+        '
+        ' Punkt und komma bei Integer ungültig
+        '
+        If keyAsc = 44 Or keyAsc = 46 Then
+            ' For real ranges, a typed culture separator passes through unchecked. Any other dot
+            ' or comma is swallowed and the separator is added at the end if none is present. With
+            ' a comma separator, typing "." in "3" gives "3,".
+            If Me.RangeOfValue = NumEdit.RangeValue.Num_Integer Or Me.RangeOfValue = NumEdit.RangeValue.Num_IntegerPlus Then
+                e.Handled = True
+            Else
+                If e.KeyChar <> _NumberDecimalSeparator Then
+                    ' nur ein Dezimaltrennzeichen
+                    ' Sicherstellen, dass keins in der Text-Property vorhanden ist
+                    e.Handled = True
+                    ' The second test always holds when the first does, so this only asks whether
+                    ' a separator is already present. The text is reassigned rather than inserted
+                    ' at the caret.
+                    If Not (Me.Text.IndexOf(_NumberDecimalSeparator) >= 0 And Me.Text.IndexOf(_NumberDecimalSeparator) < Me.Text.Length) Then
+                        Me.Text = Me.Text & _NumberDecimalSeparator
+                    End If
+                End If
+            End If
+            Exit Sub
+        End If
+        ' Vorzeichen
+        If keyAsc = 45 Then Exit Sub
+        ' Zahlen 0 -9
+        If keyAsc >= 48 And keyAsc <= 57 Then Exit Sub
+    End Sub
+    '
+    ' wenn eine Taste gedrückt wird
+    '
+    Private Sub NumComboBox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
+        Select Case e.KeyCode
+            Case Keys.Up
+                ' Escape restores the text saved on Enter or Click and raises Cancel on every
+                ' Windows version.
+                If Not OsVista Then SendKeys.Send("+{TAB}")
+            Case Keys.Down
+                If Not OsVista Then SendKeys.Send("{TAB}")
+            Case Keys.Enter
+                If Not OsVista Then SendKeys.Send("{TAB}")
+            Case Keys.Escape
+                Me.Text = _PreText
+                ' Event wenn geändert
+                RaiseEvent Cancel(Me, System.EventArgs.Empty)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Both overrides skip the base behaviour, so item refreshes and items set through SetItemsCore
+    ''' have no effect.
+    ''' </summary>
+    Protected Overrides Sub RefreshItem(ByVal index As Integer)
+    End Sub
+
+    Protected Overrides Sub SetItemsCore(ByVal items As IList)
+
+    End Sub
+
+End Class
