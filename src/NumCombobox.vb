@@ -172,6 +172,8 @@ Public Class NumComboBox
         If Not Me.Visible Then
             Exit Sub
         End If
+        ' Each check starts without the error of an earlier one.
+        _Error = 0
 
         Try
 
@@ -236,7 +238,10 @@ Public Class NumComboBox
             ' AfterChanged fires only without an error and only when the text differs from the
             ' value saved on Enter or Click.
             If _Error <> 0 Then
+                ' Focus raises Enter, which resets _Error, so the code is set again after it.
+                Dim ErrorCode As Integer = _Error
                 Me.Focus()
+                _Error = ErrorCode
             Else
                 If Me.Text <> _PreText Then
                     ' Event wenn geändert

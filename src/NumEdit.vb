@@ -182,6 +182,8 @@ Public Class NumEdit
         If Not Me.Visible Then
             Exit Sub
         End If
+        ' Each check starts without the error of an earlier one.
+        _Error = 0
 
         Try
 
@@ -243,7 +245,10 @@ Public Class NumEdit
             End If
 
             If _Error <> 0 Then
+                ' Focus raises Enter, which resets _Error, so the code is set again after it.
+                Dim ErrorCode As Integer = _Error
                 Me.Focus()
+                _Error = ErrorCode
             Else
                 ' AfterChanged is raised only without an error and when the text differs from the
                 ' value saved on Enter or Click.
