@@ -179,7 +179,7 @@ Public Class PageFrame
             ' Y is the bottom edge of row _Row within its page. Row 41 with 40 rows per page gives
             ' Top + 1 * HeightRow, while row 41 is drawn at Top. X is left from the last text
             ' output.
-            _Current.Y = _ClientBounds.Top + (_Row - (_Row - 1) \ _RowsPage * _RowsPage) * _HeightRow
+            _Current.Y = _ClientBounds.Top + (_Row - ((_Row - 1) \ _RowsPage) * _RowsPage) * _HeightRow
             Return _Current
         End Get
     End Property
