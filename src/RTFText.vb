@@ -48,7 +48,7 @@ Public Class RTFText
                 ' b1 is the first digit after the three-character \t[ marker. For "a\t[3]b", z
                 ' is 1, b1 and e1 end up as 4, and the marker becomes three \t escapes.
                 b1 = z + 3
-                e1 = Text.Substring(b1 + 1).IndexOf("]"c) + b1 - 1
+                e1 = Text.Substring(b1 + 1).IndexOf("]"c) + b1
                 If e1 < b1 Then
                     e1 = b1
                 End If
