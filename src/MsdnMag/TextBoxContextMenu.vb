@@ -52,7 +52,7 @@ Public Class TextBoxContextMenu
 
         ' The following line checks if there is text in the clipboard. If not,
         ' this disables the Paste menu item.
-        Me.MenuItems.Item(4).Enabled = Clipboard.GetDataObject().GetDataPresent(GetType(String))
+        Me.MenuItems.Item(4).Enabled = Clipboard.ContainsText()
 
         Me.MenuItems.Item(5).Enabled = Tbox.SelectionLength > 0
 
