@@ -33,6 +33,8 @@ Public Class Table
     Private _HeadColCombineList As New System.Collections.ArrayList
     Private _OptimizedForFax As Boolean = False
     Private _ColorBlackWhite As Boolean = False
+    ' How much Draw has cut from row 0 for the header band since Init.
+    Private _HeadColCombineCut As Single
 
     Public Property ColorBlackWhite() As Boolean
         Get
@@ -241,6 +243,7 @@ Public Class Table
         Me._RowHeight.Clear()
         Me._ColWidth.Clear()
         Me._HeadColCombineList.Clear()
+        Me._HeadColCombineCut = 0
         Me._Left = Left
         Me._Top = Top
         Me._Width = Width
@@ -312,9 +315,10 @@ Public Class Table
 
         If Me._HeadColCombineList.Count > 0 Then
             ' The header band is cut from row 0's stored height so the total height stays the
-            ' same. This changes _RowHeight(0) on every call, and TextMatrix and SelectRow
+            ' same. It is cut once, so a repaint keeps the rows, and TextMatrix and SelectRow
             ' then use the reduced value.
-            Me._RowHeight(0) = CSng(Me._RowHeight(0)) - Me._HeadColCombineHeight
+            Me._RowHeight(0) = CSng(Me._RowHeight(0)) + Me._HeadColCombineCut - Me._HeadColCombineHeight
+            Me._HeadColCombineCut = Me._HeadColCombineHeight
             For Index As Integer = 0 To Me._HeadColCombineList.Count - 1
                 Dim Item As TableHeaderColCombine = Me._HeadColCombineList(Index)
                 Dim Width As Single

@@ -52,6 +52,8 @@ Public Class TableTests
         t.HeadColCombineHeight = 10
         t.ColorHeadColCombine = Color.Yellow
         t.AddHeadColCombine(1, 2, "")
+        ' A repaint draws the same.
+        Paint(AddressOf t.Draw)
         Dim bm = Paint(AddressOf t.Draw)
         Assert.Equal(Color.Yellow.ToArgb(), bm.GetPixel(250, 15).ToArgb())
         Assert.Equal(Color.Black.ToArgb(), bm.GetPixel(110, 15).ToArgb())
