@@ -85,7 +85,6 @@ Public Class MainForm
     Private Sub ShowStatus(ByVal sender As Object, ByVal e As EventArgs)
         Dim InRange As Boolean = If(TypeOf sender Is NumEdit, CType(sender, NumEdit).NotError, CType(sender, NumComboBox).NotError)
         Status.Status = If(InRange, VisualStatus.eVisualStatus.OK, VisualStatus.eVisualStatus.IsError)
-        Status.Invalidate()
     End Sub
 
     Private Sub OpenFile(ByVal sender As Object, ByVal e As EventArgs)

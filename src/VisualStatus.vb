@@ -18,6 +18,7 @@ Public Class VisualStatus
         End Get
         Set(ByVal Value As eVisualStatus)
             _VisualStatus = Value
+            Me.Invalidate()
         End Set
 
     End Property

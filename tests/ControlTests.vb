@@ -88,6 +88,12 @@ Public Class ControlTests
             Next
             Assert.Equal(5, Seen.Count)
             Assert.DoesNotContain(h.Form.BackColor.ToArgb(), Seen)
+            ' A new status repaints the control by itself.
+            Dim Painted As Integer
+            AddHandler v.Paint, Sub() Painted += 1
+            v.Status = VisualStatus.eVisualStatus.IsError
+            Application.DoEvents()
+            Assert.True(Painted > 0)
         End Using
     End Sub
 
