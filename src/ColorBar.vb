@@ -52,5 +52,8 @@ Public Class ColorBar
         lgb.WrapMode = WrapMode.TileFlipX
         g.FillRectangle(lgb, rFill)
         e.Graphics.DrawImage(bm, 0, 0, rFill, GraphicsUnit.Pixel)
+        lgb.Dispose()
+        g.Dispose()
+        bm.Dispose()
     End Sub
 End Class
