@@ -48,6 +48,7 @@ Public Class TransparencyControl
         ' must not draw in that colour (Green by default).
         myBitmap.MakeTransparent(_TransparenyColor)
         e.Graphics.DrawImage(myBitmap, 0, 0)
+        myGraphics.Dispose()
         myBitmap.Dispose()
     End Sub
 
