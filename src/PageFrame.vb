@@ -271,8 +271,8 @@ Public Class PageFrame
             _ClientBounds.Width = .Width - 2 * _Offset_LeftRight
             _ClientBounds.Height = .Height - _Header_Height - _Footer_Height - 2 * _Offset_TopBottom
         End With
-        ' Any failure is swallowed; _HeightRow and _RowsPage then keep their previous values,
-        ' which are 0 before the first successful call.
+        ' A failure goes on to the caller; _HeightRow and _RowsPage then keep their previous
+        ' values, which are 0 before the first successful call.
         Try
             g = _Printer.PrintDocument.PrinterSettings.CreateMeasurementGraphics
             ' Measure in millimetres so the row height matches the client bounds.
@@ -286,6 +286,7 @@ Public Class PageFrame
             _RowsPage = Int(_ClientBounds.Height / _HeightRow)
 
         Catch
+            Throw
         End Try
 
     End Sub

@@ -99,6 +99,12 @@ Public Class PageFrameTests
     End Sub
 
     <Fact>
+    Public Sub InitReportsWhatKeepsItFromMeasuring()
+        ' SetMarginBounds leaves no document when the printer is invalid.
+        Assert.ThrowsAny(Of Exception)(Sub() Frame.Init(New Print_PHYSICAL))
+    End Sub
+
+    <Fact>
     Public Sub RowRulesAcrossPages()
         Dim rp = RowsPage
         Assert.Equal(1, Frame.PageOfRow(rp))
