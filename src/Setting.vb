@@ -45,11 +45,13 @@ Public Class Setting
         Else
             m_UserName = UserName
         End If
-        ' No external DTDs or entities are resolved while loading.
+        ' No external DTDs or entities are resolved while loading. Only a missing file starts
+        ' an empty document; a file that can't be read goes on to the caller, so that Save does
+        ' not overwrite it.
         m_XMLDoc.XmlResolver = Nothing
         Try
             m_XMLDoc.Load(m_FileName)
-        Catch
+        Catch When Not File.Exists(m_FileName)
             Dim xmlDef As String = "<?xml version='1.0' encoding='ISO-8859-1'?><DOCUMENT ></DOCUMENT>"
             m_XMLDoc.LoadXml(xmlDef.Replace("'", """"))
         End Try

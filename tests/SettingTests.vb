@@ -19,6 +19,13 @@ Public Class SettingTests
     End Sub
 
     <Fact>
+    Public Sub AFileThatCannotBeReadFailsTheLoad()
+        Directory.CreateDirectory(Path.GetDirectoryName(FileName))
+        File.WriteAllText(FileName, "<DOCUMENT><Tester>")
+        Assert.ThrowsAny(Of Xml.XmlException)(Sub() Setting.Load(FileName, "Tester"))
+    End Sub
+
+    <Fact>
     Public Sub MissingSectionOrKeyGivesTheDefault()
         Setting.Load(FileName, "Tester")
         Setting.SetValue("A\B", "Key", "v")
