@@ -556,8 +556,8 @@ Public Class PageFrame
     Public Sub SetRowAtCurrentY(ByVal Y As Double)
 
         ' Keeps the page base and adds the row under Y: row 45, 40 rows per page, Y = Top + 9.3,
-        ' height 4.5 gives 40 + 2 + 1 = 43. A Y above Top counts as 0.
-        _Row = Int(_Row / _RowsPage) * _RowsPage + Int(Math.Max(0, Y - _ClientBounds.Top) / _HeightRow) + 1
+        ' height 4.5 gives 40 + 2 + 1 = 43; row 40 keeps base 0. A Y above Top counts as 0.
+        _Row = Int((_Row - 1) / _RowsPage) * _RowsPage + Int(Math.Max(0, Y - _ClientBounds.Top) / _HeightRow) + 1
 
     End Sub
 End Class

@@ -137,6 +137,9 @@ Public Class PageFrameTests
         Assert.Equal(rp + 3, Frame.Row)
         Frame.SetRowAtCurrentY(0)
         Assert.Equal(rp + 1, Frame.Row)
+        Frame.Row = rp
+        Frame.SetRowAtCurrentY(0)
+        Assert.Equal(1, Frame.Row)
     End Sub
 
     <Fact>
