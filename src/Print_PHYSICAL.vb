@@ -122,7 +122,7 @@ Public Class Print_PHYSICAL
             g.PageUnit = GraphicsUnit.Millimeter
 
             ' Subtract the non-printable offset, clamping at 0. Left 25 with offset 4.23 gives X =
-            ' 21. Width on A4: 210 - 21 - 10 = 179, capped by the printable width.
+            ' 21. Width on A4: 210 - 25 - 10 = 175, capped by the printable width.
             If Not PrintDoc.DefaultPageSettings.Landscape Then
 
                 ' lefttop X,Y - MarginBound in Abhängigkeit der "nicht bedruckbaren Ränder" des Druckers
@@ -130,16 +130,16 @@ Public Class Print_PHYSICAL
                 m_MarginBounds.Y = CInt(Math.Max(Top - m_OffSet_Y, 0))
 
                 ' width,height von MarginBound in Abhängigkeit der "nicht bedruckbaren Ränder" des Druckers
-                m_MarginBounds.Width = CInt(Math.Min(m_PrintWidth_PHYSICAL - m_MarginBounds.X - Right, m_PrintWidth))
-                m_MarginBounds.Height = CInt(Math.Min(m_PrintHeight_PHYSICAL - m_MarginBounds.Y - Bottom, m_PrintHeight))
+                m_MarginBounds.Width = CInt(Math.Min(m_PrintWidth_PHYSICAL - Left - Right, m_PrintWidth))
+                m_MarginBounds.Height = CInt(Math.Min(m_PrintHeight_PHYSICAL - Top - Bottom, m_PrintHeight))
             Else
                 ' In landscape the bounds run along the long side: Top becomes X, Right becomes Y,
                 ' and the physical height and width swap.
                 m_MarginBounds.X = CInt(Math.Max(Top - m_OffSet_Y, 0))
                 m_MarginBounds.Y = CInt(Math.Max(Right - m_OffSet_X, 0))
 
-                m_MarginBounds.Width = CInt(Math.Min(m_PrintHeight_PHYSICAL - m_MarginBounds.X - Bottom, m_PrintHeight))
-                m_MarginBounds.Height = CInt(Math.Min(m_PrintWidth_PHYSICAL - m_MarginBounds.Y - Left, m_PrintWidth))
+                m_MarginBounds.Width = CInt(Math.Min(m_PrintHeight_PHYSICAL - Top - Bottom, m_PrintHeight))
+                m_MarginBounds.Height = CInt(Math.Min(m_PrintWidth_PHYSICAL - Right - Left, m_PrintWidth))
             End If
 
         Catch ex As InvalidPrinterException
