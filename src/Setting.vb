@@ -45,6 +45,8 @@ Public Class Setting
         Else
             m_UserName = UserName
         End If
+        ' The name becomes an element name, so a space or a leading digit is encoded.
+        m_UserName = System.Xml.XmlConvert.EncodeLocalName(m_UserName)
         ' No external DTDs or entities are resolved while loading. Only a missing file starts
         ' an empty document; a file that can't be read goes on to the caller, so that Save does
         ' not overwrite it.

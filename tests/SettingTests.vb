@@ -5,17 +5,17 @@ Public Class SettingTests
 
     <Fact>
     Public Sub NestedValuesAreReadBackAfterSaveAndLoad()
-        Setting.Load(FileName, "Tester")
+        Setting.Load(FileName, "Test User")
         Setting.SetValue("Window\Main", "Left", "12")
         Setting.SetValue("Window\Main", "Left", "14")
         Setting.SetValue("Window", "State", "Max")
         Setting.Save()
         Setting.Load(FileName, "Other")
         Assert.Equal("none", Setting.GetValue("Window\Main", "Left", "none"))
-        Setting.Load(FileName, "Tester")
+        Setting.Load(FileName, "Test User")
         Assert.Equal("14", Setting.GetValue("Window\Main", "Left", "none"))
         Assert.Equal("Max", Setting.GetValue("Window", "State", "none"))
-        Assert.Contains("<Tester><Window><Main><LeftValue=""14""/>", String.Concat(File.ReadAllText(FileName).Where(Function(c) Not Char.IsWhiteSpace(c))))
+        Assert.Contains("<Test_x0020_User><Window><Main><LeftValue=""14""/>", String.Concat(File.ReadAllText(FileName).Where(Function(c) Not Char.IsWhiteSpace(c))))
     End Sub
 
     <Fact>
