@@ -97,8 +97,12 @@ Public Class Table
 
         Set(ByVal Value As Int32)
             Me._Cols = Math.Max(Value, 1)
-            ' Unlike Rows, this keeps the widths. Capacity may not drop below the current
-            ' count, which is why Init clears the lists first.
+            ' Unlike Rows, this keeps the widths of the columns that stay, and a new column
+            ' starts at width 0 until ColWidth sets it. Init clears the list and adds its own.
+            If Me._ColWidth.Count > Me._Cols Then Me._ColWidth.RemoveRange(Me._Cols, Me._ColWidth.Count - Me._Cols)
+            Do While Me._ColWidth.Count > 0 And Me._ColWidth.Count < Me._Cols
+                Me._ColWidth.Add(0.0F)
+            Loop
             Me._ColWidth.Capacity = Value
         End Set
     End Property

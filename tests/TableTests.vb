@@ -96,6 +96,20 @@ Public Class TableTests
     End Sub
 
     <Fact>
+    Public Sub ColsKeepsTheWidthsOfTheColumnsThatStay()
+        Dim t = NewTable()
+        t.Cols = 2
+        t.Cols = 4
+        t.ColWidth(2) = 30
+        t.ColWidth(3) = 20
+        Dim bm = Paint(AddressOf t.Draw)
+        For Each x In {10, 110, 210, 240, 260}
+            Assert.Equal(Color.Black.ToArgb(), bm.GetPixel(x, 60).ToArgb())
+        Next
+        Assert.Equal(Color.White.ToArgb(), bm.GetPixel(310, 60).ToArgb())
+    End Sub
+
+    <Fact>
     Public Sub FormattedTextWithABoldPart()
         Dim t = NewTable()
         Dim Plain = Host.Ink(Paint(Sub(g) t.fTextMatrix(g, 2, 1, "ABC DEF")), New Rectangle(0, 0, 330, 130))
