@@ -82,8 +82,8 @@ Public Class Table
         End Get
 
         Set(ByVal Value As Int32)
-            ' Clears the heights, so after changing Rows only Init refills them. The indexer
-            ' tests Index against Capacity, not Count.
+            ' Clears the heights, so after changing Rows only Init refills them; until then the
+            ' indexer reads 0 and ignores writes.
             Me._RowHeight.Clear()
             Me._Rows = Math.Max(Value, 1)
             Me._RowHeight.Capacity = Value
@@ -173,7 +173,7 @@ Public Class Table
     ''' </summary>
     Default Public Property RowHeight(ByVal Index As Int32) As Single
         Get
-            If Index < Me._RowHeight.Capacity Then
+            If Index < Me._RowHeight.Count Then
                 Return CSng(Me._RowHeight(Index))
             Else
                 Return 0
@@ -181,10 +181,10 @@ Public Class Table
         End Get
 
         Set(ByVal Value As Single)
-            If Index < Me._RowHeight.Capacity Then
+            If Index < Me._RowHeight.Count Then
                 Me._RowHeight(Index) = Value
                 Me._Height = 0
-                For i As Int32 = 0 To Me._RowHeight.Capacity - 1
+                For i As Int32 = 0 To Me._RowHeight.Count - 1
                     Me._Height += CSng(Me._RowHeight(i))
                 Next
             End If
@@ -272,7 +272,7 @@ Public Class Table
 
     Public Property ColWidth(ByVal Index As Int32) As Single
         Get
-            If Index < Me._ColWidth.Capacity Then
+            If Index < Me._ColWidth.Count Then
                 Return CSng(Me._ColWidth(Index))
             Else
                 Return 0
@@ -280,10 +280,10 @@ Public Class Table
         End Get
 
         Set(ByVal Value As Single)
-            If Index < Me._ColWidth.Capacity Then
+            If Index < Me._ColWidth.Count Then
                 Me._ColWidth(Index) = Value
                 Me._Width = 0
-                For i As Int32 = 0 To Me._ColWidth.Capacity - 1
+                For i As Int32 = 0 To Me._ColWidth.Count - 1
                     Me._Width += CSng(Me._ColWidth(i))
                 Next
             End If
