@@ -92,7 +92,8 @@ Public Class Print_PHYSICAL
         Dim hdc As IntPtr
         Dim err As InvalidPrinterException
 
-
+        m_InvalidPrinterException = False
+        m_ExceptionMessage = String.Empty
         Try
 
             g = PrintDoc.PrinterSettings.CreateMeasurementGraphics
@@ -141,6 +142,7 @@ Public Class Print_PHYSICAL
                 m_MarginBounds.Width = CInt(Math.Min(m_PrintHeight_PHYSICAL - Top - Bottom, m_PrintHeight))
                 m_MarginBounds.Height = CInt(Math.Min(m_PrintWidth_PHYSICAL - Right - Left, m_PrintWidth))
             End If
+            g.Dispose()
 
         Catch ex As InvalidPrinterException
             err = ex
