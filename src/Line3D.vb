@@ -31,8 +31,10 @@ Public Class Line3D
     ''' height stays unpainted.
     ''' </summary>
     Private Sub Line3D_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
-        e.Graphics.DrawLine(New System.Drawing.Pen(_Color1, 1), 1, 1, Me.Size.Width, 1)
-        e.Graphics.DrawLine(New System.Drawing.Pen(_Color2, 1), 1, 2, Me.Size.Width, 2)
+        Using Pen1 As New System.Drawing.Pen(_Color1, 1), Pen2 As New System.Drawing.Pen(_Color2, 1)
+            e.Graphics.DrawLine(Pen1, 1, 1, Me.Size.Width, 1)
+            e.Graphics.DrawLine(Pen2, 1, 2, Me.Size.Width, 2)
+        End Using
     End Sub
 
     Private Sub Line3D_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
