@@ -89,12 +89,13 @@ Public Class Setting
             NewNode.SetAttribute("Value", Value)
         Else
             Dim attr As System.Xml.XmlAttribute = tnode.Attributes("Value")
+            If attr Is Nothing Then attr = tnode.Attributes.Append(m_XMLDoc.CreateAttribute("Value"))
             attr.Value = Value
         End If
     End Sub
     ''' <summary>
     ''' Returns the stored text as a String, not converted to DefaultValue's type. DefaultValue
-    ''' comes back when any section level or the key is missing.
+    ''' comes back when any section level or the key is missing, or the key holds no value.
     ''' </summary>
     Public Shared Function GetValue(ByVal Section As String, ByVal Key As String, ByVal DefaultValue As Object) As Object
         Dim Arr() As String = Section.Split("\"c)
@@ -114,6 +115,7 @@ Public Class Setting
             Return DefaultValue
         Else
             Dim attr As System.Xml.XmlAttribute = tnode.Attributes("Value")
+            If attr Is Nothing Then Return DefaultValue
             Return attr.Value
         End If
     End Function
