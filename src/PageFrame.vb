@@ -279,6 +279,7 @@ Public Class PageFrame
             g.PageUnit = GraphicsUnit.Millimeter
             g.PageScale = 1
             rf = g.MeasureString("ABC", _Font)
+            g.Dispose()
 
             _HeightRow = rf.Height
 
@@ -424,6 +425,7 @@ Public Class PageFrame
                 imageAttributes.SetColorMatrix(_ColorMatrix)
 
                 g.DrawImage(_LogoBitmap, bounds, 0, 0, _LogoBitmap.Width, _LogoBitmap.Height, GraphicsUnit.Pixel, imageAttributes)
+                imageAttributes.Dispose()
 
 
                 'Rahmen
@@ -546,6 +548,8 @@ Public Class PageFrame
             g.RotateTransform(-90)
             g.DrawString(_TextDALNONO_LANLADEX & _Copyright, Font1, Brushes.Black, 0, 0)
             g.Restore(xState)
+            Pen1.Dispose()
+            Font1.Dispose()
 
 
         End If
