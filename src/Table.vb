@@ -336,9 +336,11 @@ Public Class Table
                 For i As Integer = Item.StartCol To Item.EndCol
                     Width += CSng(Me._ColWidth(i))
                 Next
-                g.FillRectangle(New SolidBrush(_TmpColorHeadColCombine), xPos, yPos, Width, Me._HeadColCombineHeight)
-                g.DrawRectangle(myPen, xPos, yPos, Width, Me._HeadColCombineHeight)
-                g.DrawString(Item.Text, New System.Drawing.Font(Me._Font.Name, Me._Font.Size, FontStyle.Bold), Brushes.Black, New RectangleF(xPos, yPos, Width, Me._HeadColCombineHeight + Me._LineWidth), Me._StringFormat)
+                Using HeadBrush As New SolidBrush(_TmpColorHeadColCombine), HeadFont As New System.Drawing.Font(Me._Font.Name, Me._Font.Size, FontStyle.Bold)
+                    g.FillRectangle(HeadBrush, xPos, yPos, Width, Me._HeadColCombineHeight)
+                    g.DrawRectangle(myPen, xPos, yPos, Width, Me._HeadColCombineHeight)
+                    g.DrawString(Item.Text, HeadFont, Brushes.Black, New RectangleF(xPos, yPos, Width, Me._HeadColCombineHeight + Me._LineWidth), Me._StringFormat)
+                End Using
             Next
             yPos += Me._HeadColCombineHeight
         End If
@@ -357,11 +359,14 @@ Public Class Table
                 End If
                 ' The fill comes before the border so it does not paint over the line.
                 If Col < Me._FixedCols Or Row < Me._FixedRows Then
-                    g.FillRectangle(New SolidBrush(_TmpColorFixed), xPos, yPos, CSng(Me._ColWidth(Col)), CSng(Me._RowHeight(Row)))
+                    Using FixedBrush As New SolidBrush(_TmpColorFixed)
+                        g.FillRectangle(FixedBrush, xPos, yPos, CSng(Me._ColWidth(Col)), CSng(Me._RowHeight(Row)))
+                    End Using
                 End If
                 g.DrawRectangle(myPen, xPos, yPos, CSng(Me._ColWidth(Col)), CSng(Me._RowHeight(Row)))
             Next
         Next
+        myPen.Dispose()
     End Sub
 
     ''' <summary>
@@ -483,6 +488,7 @@ Public Class Table
         ' The frame is inset by two line widths on each side so the double-width pen stays
         ' inside the row. With LineWidth 1 it is Width - 4 wide.
         g.DrawRectangle(pen, Me._Left + (2 * Me._LineWidth), yPos + (2 * Me._LineWidth), Me._Width - (4 * Me._LineWidth), CSng(Me._RowHeight(Row)) - (4 * Me._LineWidth))
+        pen.Dispose()
     End Sub
 
     ''' <summary>
