@@ -249,9 +249,11 @@ Public Class NumComboBox
                 End If
             End If
         Catch ex As Exception
-            ' This path shows the message and returns focus, but leaves _Error unchanged.
+            ' This path shows the message and returns focus; a value that does not convert
+            ' counts as an input error, as a formula error does.
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Focus()
+            _Error = 130
         End Try
 
     End Sub

@@ -258,10 +258,10 @@ Public Class NumEdit
                 End If
             End If
         Catch ex As Exception
-            ' _Error keeps its value here, so a conversion failure does not by itself set NotError
-            ' to False.
+            ' A value that does not convert counts as an input error, as a formula error does.
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Focus()
+            _Error = 130
         End Try
 
     End Sub
