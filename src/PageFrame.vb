@@ -273,22 +273,17 @@ Public Class PageFrame
         End With
         ' A failure goes on to the caller; _HeightRow and _RowsPage then keep their previous
         ' values, which are 0 before the first successful call.
-        Try
-            g = _Printer.PrintDocument.PrinterSettings.CreateMeasurementGraphics
-            ' Measure in millimetres so the row height matches the client bounds.
-            g.PageUnit = GraphicsUnit.Millimeter
-            g.PageScale = 1
-            rf = g.MeasureString("ABC", _Font)
-            g.Dispose()
+        g = _Printer.PrintDocument.PrinterSettings.CreateMeasurementGraphics
+        ' Measure in millimetres so the row height matches the client bounds.
+        g.PageUnit = GraphicsUnit.Millimeter
+        g.PageScale = 1
+        rf = g.MeasureString("ABC", _Font)
+        g.Dispose()
 
-            _HeightRow = rf.Height
+        _HeightRow = rf.Height
 
-            ' Int drops a partial row: 231 mm at 4.5 mm per row gives 51 rows.
-            _RowsPage = Int(_ClientBounds.Height / _HeightRow)
-
-        Catch
-            Throw
-        End Try
+        ' Int drops a partial row: 231 mm at 4.5 mm per row gives 51 rows.
+        _RowsPage = Int(_ClientBounds.Height / _HeightRow)
 
     End Sub
 
