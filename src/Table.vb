@@ -316,6 +316,7 @@ Public Class Table
             _TmpColorFixed = ConvertColorToBlackWhite(Me._ColorFixed)
             _TmpColorHeadColCombine = ConvertColorToBlackWhite(Me._ColorHeadColCombine)
         End If
+        Dim FixedBrush As New SolidBrush(_TmpColorFixed)
 
         If Me._HeadColCombineList.Count > 0 Then
             ' The header band is cut from row 0's stored height so the total height stays the
@@ -359,13 +360,12 @@ Public Class Table
                 End If
                 ' The fill comes before the border so it does not paint over the line.
                 If Col < Me._FixedCols Or Row < Me._FixedRows Then
-                    Using FixedBrush As New SolidBrush(_TmpColorFixed)
-                        g.FillRectangle(FixedBrush, xPos, yPos, CSng(Me._ColWidth(Col)), CSng(Me._RowHeight(Row)))
-                    End Using
+                    g.FillRectangle(FixedBrush, xPos, yPos, CSng(Me._ColWidth(Col)), CSng(Me._RowHeight(Row)))
                 End If
                 g.DrawRectangle(myPen, xPos, yPos, CSng(Me._ColWidth(Col)), CSng(Me._RowHeight(Row)))
             Next
         Next
+        FixedBrush.Dispose()
         myPen.Dispose()
     End Sub
 
