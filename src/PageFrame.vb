@@ -156,8 +156,8 @@ Public Class PageFrame
         Get
             Return _Row
         End Get
-        Set(ValueOnuse As Integer)
-            _Row = ValueOnuse
+        Set(ByVal Value As Integer)
+            _Row = Value
         End Set
     End Property
     Public ReadOnly Property HeightRow() As Single
