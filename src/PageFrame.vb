@@ -401,7 +401,7 @@ Public Class PageFrame
                 Dim imageX As Single
                 Dim imageY As Single
 
-                Dim imageSize As SizeF
+                Dim textSize As SizeF
                 ' Pixels divided by DPI times 25.4 give mm: 200 px at 96 dpi is 52.9 mm.
                 imageX = CSng(((_LogoBitmap.Width / _LogoBitmap.HorizontalResolution) * 25.4))
                 imageY = CSng(((_LogoBitmap.Height / _LogoBitmap.VerticalResolution) * 25.4))
@@ -474,7 +474,7 @@ Public Class PageFrame
                 g.DrawLine(Pen1, ptf1, ptf2)
 
                 'hier Rechteck Neu
-                imageSize = g.MeasureString("ABC", Font1)
+                textSize = g.MeasureString("ABC", Font1)
 
                 rf.X = .Left + _Logo_Width + 1
                 rf.Y = .Top + 1
@@ -486,10 +486,10 @@ Public Class PageFrame
                 g.SetClip(rf)
 
                 g.DrawString(_Project_Heading, Font1, Brushes.Black, rf.X, rf.Y)
-                g.DrawString(_Project(0), Font1, Brushes.Black, rf.X, rf.Y + imageSize.Height)
-                g.DrawString(_Project(1), Font1, Brushes.Black, rf.X, rf.Y + 2 * imageSize.Height)
-                g.DrawString(_Project(2), Font1, Brushes.Black, rf.X, rf.Y + 3 * imageSize.Height)
-                g.DrawString(_addInfo, Font1, Brushes.Black, rf.X, rf.Y + 4 * imageSize.Height)
+                g.DrawString(_Project(0), Font1, Brushes.Black, rf.X, rf.Y + textSize.Height)
+                g.DrawString(_Project(1), Font1, Brushes.Black, rf.X, rf.Y + 2 * textSize.Height)
+                g.DrawString(_Project(2), Font1, Brushes.Black, rf.X, rf.Y + 3 * textSize.Height)
+                g.DrawString(_addInfo, Font1, Brushes.Black, rf.X, rf.Y + 4 * textSize.Height)
 
 
                 rf.X = rf.X + _BV_Width
@@ -498,12 +498,12 @@ Public Class PageFrame
                 g.SetClip(rf)
 
                 g.DrawString(_ProNr_Heading, Font1, Brushes.Black, rf.X, rf.Y)
-                g.DrawString(_Project.PrNr, Font1, Brushes.Black, rf.X, rf.Y + imageSize.Height)
+                g.DrawString(_Project.PrNr, Font1, Brushes.Black, rf.X, rf.Y + textSize.Height)
 
                 rf.X = rf.X + _Pos_Width / 2
                 g.SetClip(rf)
                 g.DrawString(_Side_Heading, Font1, Brushes.Black, rf.X, rf.Y)
-                g.DrawString(Side, Font1, Brushes.Black, rf.X, rf.Y + imageSize.Height)
+                g.DrawString(Side, Font1, Brushes.Black, rf.X, rf.Y + textSize.Height)
 
                 ' Back to the left edge of the position column, lower half, full column width.
                 rf.X = rf.X - _Pos_Width / 2
@@ -511,7 +511,7 @@ Public Class PageFrame
                 rf.Width = _Pos_Width - 2
                 g.SetClip(rf)
                 g.DrawString(_Pos_Heading, Font1, Brushes.Black, rf.X, rf.Y)
-                g.DrawString(Position, Font1, Brushes.Black, rf.X, rf.Y + imageSize.Height)
+                g.DrawString(Position, Font1, Brushes.Black, rf.X, rf.Y + textSize.Height)
 
                 ' The footer address cell spans the width left of the date column.
                 rf.X = CSng(.Left + 1)
@@ -523,7 +523,7 @@ Public Class PageFrame
                 g.SetClip(rf)
 
                 g.DrawString(_Project.Adr(0), Font1, Brushes.Black, rf.X, rf.Y)
-                g.DrawString(_Project.Adr(1), Font1, Brushes.Black, rf.X, rf.Y + imageSize.Height)
+                g.DrawString(_Project.Adr(1), Font1, Brushes.Black, rf.X, rf.Y + textSize.Height)
 
                 rf.X = rf.X + (.Width - _Date_Width)
                 rf.Width = _Date_Width - 2
@@ -531,7 +531,7 @@ Public Class PageFrame
 
                 g.DrawString(_Date_Heading, Font1, Brushes.Black, rf.X, rf.Y)
                 ' The print-time date in the current culture's short format.
-                g.DrawString(Date.Now.ToShortDateString, Font1, Brushes.Black, rf.X, rf.Y + imageSize.Height)
+                g.DrawString(Date.Now.ToShortDateString, Font1, Brushes.Black, rf.X, rf.Y + textSize.Height)
             End With
             g.Restore(xState)
 
