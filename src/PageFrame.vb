@@ -433,7 +433,7 @@ Public Class PageFrame
                 ' initial 75.
                 _BV_Width = .Width - _Logo_Width - _Pos_Width
 
-                ptf1.X = CSng(.Left)
+                ptf1.X = .Left
                 ptf1.Y = .Top + _Header_Height
                 ptf2.X = ptf1.X + .Width
                 ptf2.Y = ptf1.Y
@@ -441,7 +441,7 @@ Public Class PageFrame
                 g.DrawLine(Pen1, ptf1, ptf2)
 
                 ptf1.X = ptf1.X + _Logo_Width
-                ptf1.Y = CSng(.Top)
+                ptf1.Y = .Top
                 ptf2.X = ptf1.X
                 g.DrawLine(Pen1, ptf1, ptf2)
 
@@ -457,12 +457,12 @@ Public Class PageFrame
                 g.DrawLine(Pen1, ptf1, ptf2)
 
                 ptf1.X = ptf1.X + (_Pos_Width) / 2
-                ptf1.Y = CSng(.Top)
+                ptf1.Y = .Top
                 ptf2.X = ptf1.X
                 g.DrawLine(Pen1, ptf1, ptf2)
 
 
-                ptf1.X = CSng(.Left)
+                ptf1.X = .Left
                 ptf1.Y = .Top + .Height - _Footer_Height
                 ptf2.X = ptf1.X + .Width
                 ptf2.Y = ptf1.Y
@@ -514,7 +514,7 @@ Public Class PageFrame
                 g.DrawString(Position, Font1, Brushes.Black, rf.X, rf.Y + textSize.Height)
 
                 ' The footer address cell spans the width left of the date column.
-                rf.X = CSng(.Left + 1)
+                rf.X = .Left + 1
 
                 rf.Y = .Top + .Height - _Footer_Height + 1
                 rf.Width = .Width - _Date_Width - 2

@@ -102,7 +102,7 @@ Public Class RecentFile_List
         ' again. Empty values are skipped.
         For i = m_MaxCount To 1 Step -1
 
-            strFilename = CStr(Setting.GetValue(m_Recent_File_List, "File_" & CStr(i), ""))
+            strFilename = CStr(Setting.GetValue(m_Recent_File_List, "File_" & i, ""))
 
             ' Wenn eine Datei eingetragen ist, dann zur Liste dazufügen
             ' Reihenfolge von hinten aus bearbeiten
@@ -183,7 +183,7 @@ Public Class RecentFile_List
             ' Keeps the first part, "\...\" and the file name, then inserts folders from the end
             ' while they fit. With MaxSize 18, "C:\a\bbbb\cc\file.txt" becomes
             ' "C:\...\cc\file.txt".
-            Temparray = Pfad.Split(CChar("\"))
+            Temparray = Pfad.Split("\"c)
 
             Str = Temparray(0) & "\" & "..." & "\"
             Pos = Str.Length
@@ -209,7 +209,7 @@ Public Class RecentFile_List
 
         ' Every slot from 1 to MaxCount is written, filled or not.
         For i = 1 To m_MaxCount
-            Setting.SetValue(m_Recent_File_List, "File_" & CStr(i), m_FileList(i))
+            Setting.SetValue(m_Recent_File_List, "File_" & i, m_FileList(i))
         Next i
     End Sub
 End Class
