@@ -3,7 +3,7 @@ Public Class RTFText
     ''' <summary>
     ''' Carriage return plus line feed, appended by OutText and fOutText when CrLf is True.
     ''' </summary>
-    Public Shared cCrLf As String = Convert.ToChar(13).ToString() + Convert.ToChar(10).ToString()
+    Public Shared cCrLf As String = ControlChars.CrLf
 
     Private _RTFBox As System.Windows.Forms.RichTextBox = Nothing
     Public Property RTFBox() As System.Windows.Forms.RichTextBox
@@ -62,7 +62,7 @@ Public Class RTFText
         Loop While Text.IndexOf("\t[") <> -1
         ' This runs only after every marker is expanded, so the \t[ search above still sees
         ' the two-character escape.
-        Text = Text.Replace("\t", Convert.ToChar(9).ToString())
+        Text = Text.Replace("\t", ControlChars.Tab)
         Do
             b1 = Text.IndexOf("</")
             If b1 = -1 Then

@@ -392,7 +392,7 @@ Public Class Table
         For i = 1 To Row
             yPos += CSng(Me._RowHeight(i - 1))
         Next
-        Text = Text.Replace("\n", Convert.ToChar(13).ToString() + Convert.ToChar(10).ToString())
+        Text = Text.Replace("\n", ControlChars.CrLf)
         g.TranslateTransform(xPos, yPos)
         Select Case Me._AlignText
             Case eAlignText.BottomToTop
