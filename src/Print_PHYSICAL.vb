@@ -90,7 +90,6 @@ Public Class Print_PHYSICAL
 
         Dim g As Graphics
         Dim hdc As IntPtr
-        Dim err As InvalidPrinterException
 
         m_InvalidPrinterException = False
         m_ExceptionMessage = String.Empty
@@ -145,11 +144,10 @@ Public Class Print_PHYSICAL
             g.Dispose()
 
         Catch ex As InvalidPrinterException
-            err = ex
             ' Only InvalidPrinterException is caught; MarginBounds then keeps its previous values,
             ' which start at 0.
             m_InvalidPrinterException = True
-            m_ExceptionMessage = err.Message
+            m_ExceptionMessage = ex.Message
         End Try
 
     End Sub
