@@ -10,8 +10,8 @@ Public Class TextBoxContextMenu
         , MenuItemSelectAll As MenuItem
 
     ''' <summary>
-    ''' The Popup handler reaches items by index, so this order, separators included, fixes Undo=0,
-    ''' Cut=2, Copy=3, Paste=4, Delete=5 and Select All=7.
+    ''' Undo, Cut, Copy, Paste, Delete and Select All, with a separator after Undo and one before
+    ''' Select All.
     ''' </summary>
     Public Sub New()
         MyBase.New()
@@ -39,22 +39,22 @@ Public Class TextBoxContextMenu
 
         ' The following line of code checks if there are actions to undo, and
         '  sets the Undo menu item state appropriately.
-        Me.MenuItems.Item(0).Enabled = Tbox.CanUndo
+        Me.MenuItemUndo.Enabled = Tbox.CanUndo
 
         ' The following line checks if all the text is selected. If not, it enables
         ' the Select All menu item.
-        Me.MenuItems.Item(7).Enabled = (Tbox.SelectedText <> Tbox.Text)
+        Me.MenuItemSelectAll.Enabled = (Tbox.SelectedText <> Tbox.Text)
 
         ' The following lines check if text is selected in the TextBox. If
         ' not, they disable the Cut, Copy, and Delete menu items.
-        Me.MenuItems.Item(2).Enabled = Tbox.SelectionLength > 0
-        Me.MenuItems.Item(3).Enabled = Tbox.SelectionLength > 0
+        Me.MenuItemCut.Enabled = Tbox.SelectionLength > 0
+        Me.MenuItemCopy.Enabled = Tbox.SelectionLength > 0
 
         ' The following line checks if there is text in the clipboard. If not,
         ' this disables the Paste menu item.
-        Me.MenuItems.Item(4).Enabled = Clipboard.ContainsText()
+        Me.MenuItemPaste.Enabled = Clipboard.ContainsText()
 
-        Me.MenuItems.Item(5).Enabled = Tbox.SelectionLength > 0
+        Me.MenuItemDelete.Enabled = Tbox.SelectionLength > 0
 
     End Sub
 
