@@ -87,18 +87,13 @@ Public Class TextBoxContextMenu
 
     Private Sub TextBox_Delete(ByVal sender As Object, ByVal e As EventArgs)
         Dim Tbox As TextBox
-        Dim cadena As String
-        Dim texto As String
         Dim pos As Integer
         Tbox = CType(Me.SourceControl, TextBox)
-        texto = Tbox.SelectedText
         pos = Tbox.SelectionStart
 
-        cadena = Tbox.Text
         ' The selection is removed by position. "abcdef" with start 2 and length 3 becomes "abf",
         ' and the caret goes back to 2. An empty selection removes nothing.
-        cadena = cadena.Remove(pos, texto.Length)
-        Tbox.Text = cadena
+        Tbox.Text = Tbox.Text.Remove(pos, Tbox.SelectedText.Length)
         Tbox.SelectionStart = pos
 
     End Sub
