@@ -1,7 +1,6 @@
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Drawing.Printing
-Imports System.Collections.ArrayList
 
 ''' <summary>
 ''' Grid drawn onto a Graphics, with row heights and column widths in the Graphics' units. The
