@@ -304,18 +304,18 @@ Public Class Table
         Dim myPen As New System.Drawing.Pen(Color.Black, Me._LineWidth)
         Dim xPos As Single = Me._Left
         Dim yPos As Single = Me._Top
-        Dim _TmpColorFixed As Color = Me._ColorFixed
-        Dim _TmpColorHeadColCombine As Color = Me._ColorHeadColCombine
+        Dim FixedColor As Color = Me._ColorFixed
+        Dim HeadColor As Color = Me._ColorHeadColCombine
 
         ' Fax mode takes precedence over greyscale and leaves all fills white.
         If Me._OptimizedForFax Then
-            _TmpColorFixed = Color.White
-            _TmpColorHeadColCombine = Color.White
+            FixedColor = Color.White
+            HeadColor = Color.White
         ElseIf Me._ColorBlackWhite Then
-            _TmpColorFixed = ConvertColorToBlackWhite(Me._ColorFixed)
-            _TmpColorHeadColCombine = ConvertColorToBlackWhite(Me._ColorHeadColCombine)
+            FixedColor = ConvertColorToBlackWhite(Me._ColorFixed)
+            HeadColor = ConvertColorToBlackWhite(Me._ColorHeadColCombine)
         End If
-        Dim FixedBrush As New SolidBrush(_TmpColorFixed)
+        Dim FixedBrush As New SolidBrush(FixedColor)
 
         If Me._HeadColCombineList.Count > 0 Then
             ' The header band is cut from row 0's stored height so the total height stays the
@@ -336,7 +336,7 @@ Public Class Table
                 For i As Integer = Item.StartCol To Item.EndCol
                     Width += CSng(Me._ColWidth(i))
                 Next
-                Using HeadBrush As New SolidBrush(_TmpColorHeadColCombine), HeadFont As New System.Drawing.Font(Me._Font.Name, Me._Font.Size, FontStyle.Bold)
+                Using HeadBrush As New SolidBrush(HeadColor), HeadFont As New System.Drawing.Font(Me._Font.Name, Me._Font.Size, FontStyle.Bold)
                     g.FillRectangle(HeadBrush, xPos, yPos, Width, Me._HeadColCombineHeight)
                     g.DrawRectangle(myPen, xPos, yPos, Width, Me._HeadColCombineHeight)
                     g.DrawString(Item.Text, HeadFont, Brushes.Black, New RectangleF(xPos, yPos, Width, Me._HeadColCombineHeight + Me._LineWidth), Me._StringFormat)
@@ -471,7 +471,7 @@ Public Class Table
         Dim i As Int32
         Dim yPos As Single = Me._Top
         Dim pen As System.Drawing.Pen
-        Dim _TmpColor As Color
+        Dim SelectColor As Color
 
         If Me._HeadColCombineList.Count > 0 Then
             yPos += Me._HeadColCombineHeight
@@ -479,11 +479,11 @@ Public Class Table
         For i = 1 To Row
             yPos += CSng(Me._RowHeight(i - 1))
         Next
-        _TmpColor = Color.Red
+        SelectColor = Color.Red
         If Me._ColorBlackWhite Then
-            _TmpColor = ConvertColorToBlackWhite(_TmpColor)
+            SelectColor = ConvertColorToBlackWhite(SelectColor)
         End If
-        pen = New Pen(_TmpColor, 2 * Me._LineWidth)
+        pen = New Pen(SelectColor, 2 * Me._LineWidth)
         ' The frame is inset by two line widths on each side so the double-width pen stays
         ' inside the row. With LineWidth 1 it is Width - 4 wide.
         g.DrawRectangle(pen, Me._Left + (2 * Me._LineWidth), yPos + (2 * Me._LineWidth), Me._Width - (4 * Me._LineWidth), CSng(Me._RowHeight(Row)) - (4 * Me._LineWidth))
