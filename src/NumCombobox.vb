@@ -309,14 +309,14 @@ Public Class NumComboBox
     Private Sub NumComboBox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
         Select Case e.KeyCode
             Case Keys.Up
-                ' Escape restores the text saved on Enter or Click and raises Cancel on every
-                ' Windows version.
                 If Not OsVista Then SendKeys.Send("+{TAB}")
             Case Keys.Down
                 If Not OsVista Then SendKeys.Send("{TAB}")
             Case Keys.Enter
                 If Not OsVista Then SendKeys.Send("{TAB}")
             Case Keys.Escape
+                ' Escape restores the text saved on Enter or Click and raises Cancel on every
+                ' Windows version.
                 Me.Text = _PreText
                 ' Event wenn geändert
                 RaiseEvent Cancel(Me, System.EventArgs.Empty)
