@@ -45,19 +45,19 @@ Public Class CommentLine
 
     Public Property Color1() As System.Drawing.Color
         Get
-            Return Me.Line3D1.color1
+            Return Me.Line3D1.Color1
         End Get
         Set(ByVal Value As System.Drawing.Color)
-            Me.Line3D1.color1 = Value
+            Me.Line3D1.Color1 = Value
         End Set
     End Property
 
     Public Property Color2() As System.Drawing.Color
         Get
-            Return Me.Line3D1.color2
+            Return Me.Line3D1.Color2
         End Get
         Set(ByVal Value As System.Drawing.Color)
-            Me.Line3D1.color2 = Value
+            Me.Line3D1.Color2 = Value
         End Set
     End Property
 
