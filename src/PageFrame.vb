@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.text
 Imports System.Drawing.Imaging
 ''' <summary>
 ''' Draws a framed report page in millimetres and places text by row number. Rows are numbered
