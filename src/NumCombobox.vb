@@ -81,11 +81,9 @@ Public Class NumComboBox
                 If Text <> "" Then
                     Select Case _RangeOfValue
                         Case NumEdit.RangeValue.Num_Integer, NumEdit.RangeValue.Num_IntegerPlus
-                            Return (CType(Text, Integer)).ToString
+                            Return CType(Text, Integer).ToString
                         Case NumEdit.RangeValue.Num_Real, NumEdit.RangeValue.Num_RealPlus
-                            Dim dVal As Double
-                            dVal = CType(Text, Double)
-                            Return dVal.ToString
+                            Return CType(Text, Double).ToString
                         Case Else
                             Return Text
                     End Select

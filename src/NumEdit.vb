@@ -96,11 +96,9 @@ Public Class NumEdit
                 If Text <> "" Then
                     Select Case _RangeOfValue
                         Case RangeValue.Num_Integer, RangeValue.Num_IntegerPlus
-                            Return (CType(Text, Integer)).ToString
+                            Return CType(Text, Integer).ToString
                         Case RangeValue.Num_Real, RangeValue.Num_RealPlus
-                            Dim dVal As Double
-                            dVal = CType(Text, Double)
-                            Return dVal.ToString
+                            Return CType(Text, Double).ToString
                         Case Else
                             Return Text
                     End Select
